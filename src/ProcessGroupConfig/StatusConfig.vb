@@ -390,4 +390,10 @@ Public Class JobPlanerSettingsConverter
     End Function
 
 End Class
+
+''' <summary>
+''' The process group's status configuration; JobPlanerSettingsConverter names it as a target type.
+''' </summary>
+Public Class StatusConfig
+End Class
 End Namespace
