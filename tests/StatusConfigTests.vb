@@ -131,6 +131,7 @@ Public Class PropertyGridTests
                       "Replacement", "ResultingRegExPattern", "ResultingReplacement", "CellFormats"}, GridNames(New ColumnDefinition))
         Assert.Equal({"MatchingPatternType", "MatchCaseSensitive", "ContentMatchingPattern", "ResultingRegExPattern",
                       "ForegroundColor", "BackgroundColor"}, GridNames(New ColumnDefinitionCellFormat))
+        Assert.Equal({"ObjectFilter", "AutoSelectObjects", "StartDateTimeSetNow"}, GridNames(New JobPlanerSettings))
     End Sub
 
 End Class
@@ -152,6 +153,17 @@ Public Class JobPlanerSettingsTests
         settings.AutoSelectObjects = "..."
         Assert.Equal("Name LIKE 'A%'", settings.ObjectFilter)
         Assert.Equal("...", settings.AutoSelectObjects)
+    End Sub
+
+    ''' <summary>
+    ''' J10: the converter a grid finds for the settings gives the summary line.
+    ''' </summary>
+    <Fact>
+    Public Sub ConverterGivesSummaryLine()
+        Dim settings As New JobPlanerSettings With {.ObjectFilter = ".", .AutoSelectObjects = ".."}
+        Dim converter = TypeDescriptor.GetConverter(settings)
+        Assert.IsType(Of JobPlanerSettingsConverter)(converter)
+        Assert.Equal("Obj.Filter:[ObjectType='UGMASTER'] - AutoSel:Obj.:[=ObjectFilter] - AutoStart Now:[False] - ", converter.ConvertToString(settings))
     End Sub
 
 End Class

@@ -310,6 +310,7 @@ Public Class ColumnDefinitions
 End Class
 #End Region
 
+<TypeConverter(GetType(JobPlanerSettingsConverter))> _
 Public Class JobPlanerSettings
     Inherits PropertySorter
 
