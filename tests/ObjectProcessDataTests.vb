@@ -1,7 +1,7 @@
 Public Class ObjectProcessDataTests
 
     ''' <summary>
-    ''' J1: every field back to its default, the same Result_Obj kept and its ResultBol forced False.
+    ''' Every field back to its default, the same Result_Obj kept and its ResultBol forced False.
     ''' </summary>
     <Fact>
     Public Sub ResetRestoresDefaultsAndKeepsResultObject()
@@ -30,7 +30,7 @@ Public Class ObjectProcessDataTests
     End Sub
 
     ''' <summary>
-    ''' J2: state, result and versions only.
+    ''' State, result and versions only.
     ''' </summary>
     <Fact>
     Public Sub ToStringListsStateResultAndVersions()
@@ -42,7 +42,7 @@ Public Class ObjectProcessDataTests
     End Sub
 
     ''' <summary>
-    ''' J3: the serialised values come back; the result object and the logger are not written.
+    ''' The serialised values come back; the result object and the logger are not written.
     ''' </summary>
     <Fact>
     Public Sub XmlRoundTripKeepsSerialisedValues()

@@ -4,7 +4,7 @@ Imports FormatType = VALSALOR.PlmJobManager.JobServer.ProcessGroupConfig.ColumnD
 Public Class ColumnDefinitionTests
 
     ''' <summary>
-    ''' J5: the default column cuts the "[Rf:...]" result out of a ProcessResultMsg cell.
+    ''' The default column cuts the "[Rf:...]" result out of a ProcessResultMsg cell.
     ''' </summary>
     <Fact>
     Public Sub DefaultColumnExtractsResultCategory()
@@ -48,7 +48,7 @@ End Class
 Public Class ColumnDefinitionCellFormatTests
 
     ''' <summary>
-    ''' J6: the default rule colours cells containing "OK" black on light green.
+    ''' The default rule colours cells containing "OK" black on light green.
     ''' </summary>
     <Fact>
     Public Sub DefaultFormatMatchesOk()
@@ -78,7 +78,7 @@ End Class
 Public Class ColumnDefinitionsXmlTests
 
     ''' <summary>
-    ''' J7: definitions and their formats come back from XML, colours through their Html strings.
+    ''' Definitions and their formats come back from XML, colours through their Html strings.
     ''' </summary>
     <Fact>
     Public Sub XmlRoundTripKeepsDefinitionsAndColours()
@@ -123,7 +123,7 @@ Public Class PropertyGridTests
     End Function
 
     ''' <summary>
-    ''' J8: a grid expands the settings and lists their browsable properties in PropertyOrder.
+    ''' A grid expands the settings and lists their browsable properties in PropertyOrder.
     ''' </summary>
     <Fact>
     Public Sub GridListsBrowsablePropertiesInOrder()
@@ -139,7 +139,7 @@ End Class
 Public Class JobPlanerSettingsTests
 
     ''' <summary>
-    ''' J9: "." and ".." read as their filters; other values as set.
+    ''' "." and ".." read as their filters; other values as set.
     ''' </summary>
     <Fact>
     Public Sub ShorthandsExpand()
@@ -156,7 +156,7 @@ Public Class JobPlanerSettingsTests
     End Sub
 
     ''' <summary>
-    ''' J10: the converter a grid finds for the settings gives the summary line.
+    ''' The converter a grid finds for the settings gives the summary line.
     ''' </summary>
     <Fact>
     Public Sub ConverterGivesSummaryLine()
